@@ -700,7 +700,7 @@ Public Class frmMain
             ' the results are then joined with "|". The text box is used here, and it matches Dir1
             ' after CommitControls.
             .FolderExclusions = SpliceItems(MaskFolders(FixFolders(m_oSyncFile.AllValuesInSection("ExcludeFolders")), txtLocation1.Text), "|")
-            .ExtExclusions = SpliceItems(m_oSyncFile.AllValuesInSection("ExcludeExts"), ",")
+            .ExtExclusions = SpliceItems(m_oSyncFile.AllValuesInSection("ExcludeTypes"), ",")
 
             .LoadLibs() 'Sub
             ' The sync runs on the UI thread. DoEvents lets a click on Cancel reach cmdStart_Click

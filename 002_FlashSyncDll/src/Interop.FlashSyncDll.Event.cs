@@ -1,7 +1,119 @@
+using System;
+using System.Collections.Generic;
 using System.Runtime.InteropServices;
 
 namespace FlashSyncDll
 {
+    /// <summary>
+    /// The source interface of the engine's events; the sink helpers implement it.
+    /// </summary>
+    [Guid("AF64263C-7D4C-47BF-AD25-20CFA01B375E")]
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
+    public interface __CSyncEngine
+    {
+        [DispId(1)]
+        void FileError([In, MarshalAs(UnmanagedType.BStr)] ref string Path, [In] ref short Err, [In, MarshalAs(UnmanagedType.BStr)] ref string Descr);
+        [DispId(2)]
+        void FileDeleted([In, MarshalAs(UnmanagedType.BStr)] ref string Path);
+        [DispId(3)]
+        void FileModified([In, MarshalAs(UnmanagedType.BStr)] ref string Path);
+        [DispId(4)]
+        void FileAdded([In, MarshalAs(UnmanagedType.BStr)] ref string Path);
+        [DispId(5)]
+        void WorkStatus([In] ref int CurrentPos, [In] ref int MaxNumber, [In, MarshalAs(UnmanagedType.BStr)] ref string Text);
+    }
+
+    [ComEventInterface(typeof(__CSyncEngine), typeof(__CSyncEngine_EventProvider))]
+    [TypeLibType(TypeLibTypeFlags.FHidden)]
+    [ComVisible(false)]
+    public interface __CSyncEngine_Event
+    {
+        event __CSyncEngine_FileErrorEventHandler FileError;
+        event __CSyncEngine_FileDeletedEventHandler FileDeleted;
+        event __CSyncEngine_FileModifiedEventHandler FileModified;
+        event __CSyncEngine_FileAddedEventHandler FileAdded;
+        event __CSyncEngine_WorkStatusEventHandler WorkStatus;
+    }
+
+    internal sealed partial class __CSyncEngine_EventProvider
+    {
+        event __CSyncEngine_FileErrorEventHandler __CSyncEngine_Event.FileError
+        {
+            add { add_FileError(value); }
+            remove { remove_FileError(value); }
+        }
+        event __CSyncEngine_FileDeletedEventHandler __CSyncEngine_Event.FileDeleted
+        {
+            add { add_FileDeleted(value); }
+            remove { remove_FileDeleted(value); }
+        }
+        event __CSyncEngine_FileModifiedEventHandler __CSyncEngine_Event.FileModified
+        {
+            add { add_FileModified(value); }
+            remove { remove_FileModified(value); }
+        }
+        event __CSyncEngine_FileAddedEventHandler __CSyncEngine_Event.FileAdded
+        {
+            add { add_FileAdded(value); }
+            remove { remove_FileAdded(value); }
+        }
+        event __CSyncEngine_WorkStatusEventHandler __CSyncEngine_Event.WorkStatus
+        {
+            add { add_WorkStatus(value); }
+            remove { remove_WorkStatus(value); }
+        }
+    }
+
+    /// <summary>
+    /// The engine's one connection point, for __CSyncEngine: it keeps the advised sinks by cookie.
+    /// </summary>
+    internal sealed class CSyncEngineConnectionPoint : UCOMIConnectionPoint
+    {
+        private readonly UCOMIConnectionPointContainer m_oContainer;
+        private readonly Dictionary<int, __CSyncEngine> m_oSinks = new Dictionary<int, __CSyncEngine>();
+        private int m_iLastCookie;
+
+        internal CSyncEngineConnectionPoint(UCOMIConnectionPointContainer container)
+        {
+            m_oContainer = container;
+        }
+
+        /// <summary>
+        /// A copy, so that a handler may advise or unadvise while an event is raised.
+        /// </summary>
+        internal __CSyncEngine[] Sinks
+        {
+            get { return new List<__CSyncEngine>(m_oSinks.Values).ToArray(); }
+        }
+
+        public void GetConnectionInterface(out Guid pIID)
+        {
+            pIID = typeof(__CSyncEngine).GUID;
+        }
+
+        public void GetConnectionPointContainer(out UCOMIConnectionPointContainer ppCPC)
+        {
+            ppCPC = m_oContainer;
+        }
+
+        public void Advise(object pUnkSink, out int pdwCookie)
+        {
+            pdwCookie = ++m_iLastCookie;
+            m_oSinks.Add(pdwCookie, (__CSyncEngine)pUnkSink);
+        }
+
+        public void Unadvise(int dwCookie)
+        {
+            m_oSinks.Remove(dwCookie);
+        }
+
+        public void EnumConnections(out UCOMIEnumConnections ppEnum)
+        {
+            throw new NotImplementedException();
+        }
+    }
+
     /// <summary>
     /// All arguments are passed by reference to match the COM source interface signature; the event
     /// source can see changes a handler makes to them.

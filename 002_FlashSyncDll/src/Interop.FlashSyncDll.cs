@@ -56,5 +56,27 @@ namespace FlashSyncDll
         [DispId(1610809427)]
         [return: MarshalAs(UnmanagedType.Struct)]
         object FixForRenamedFolders_ForceMarkDelete();
+        string LibName { get; set; }
+        FlashCan.CUserCancel UserCancel { get; set; }
+        string Path1 { get; set; }
+        string Path2 { get; set; }
+        bool AllowCopyToDir1 { get; set; }
+        bool AllowCopyToDir2 { get; set; }
+        bool AllowDeleteFromDir1 { get; set; }
+        bool AllowDeleteFromDir2 { get; set; }
+        bool ShowUI { get; set; }
+        string FolderExclusions { get; set; }
+        string ExtExclusions { get; set; }
+    }
+
+    /// <summary>
+    /// The type callers create: New on it makes a CSyncEngineClass, and its events come from
+    /// __CSyncEngine_Event.
+    /// </summary>
+    [ComImport]
+    [Guid("59BEF098-9919-4F13-9D11-0937C234ECED")]
+    [CoClass(typeof(CSyncEngineClass))]
+    public interface CSyncEngine : _CSyncEngine, __CSyncEngine_Event
+    {
     }
 }
