@@ -702,17 +702,32 @@ namespace FlashSyncDll
 
         /// <summary>
         /// Creates in oTo the folders of oFrom that are not in oFromLib and not in oTo, so empty
-        /// folders reach the other side too.
+        /// folders reach the other side too; a folder that a planned copy or folder creates
+        /// anyway is left out.
         /// </summary>
         private static void PlanFolders(List<SyncAction> aActions, Location oFrom, Location oTo, HashSet<string> oFromLib)
         {
             if (!oTo.AllowCopyTo) return;
-            foreach (string sDir in Sorted(oFrom.PhysDirs))
+            HashSet<string> oCreated = NewFolderSet();
+            foreach (SyncAction oAction in aActions)
             {
-                if (!oFromLib.Contains(sDir) && !oTo.PhysDirs.Contains(sDir))
-                {
-                    aActions.Add(new SyncAction { From = oFrom, To = oTo, Target = sDir, IsFolder = true });
-                }
+                if (oAction.To == oTo && !oAction.IsDelete) AddParents(oCreated, oAction.Target);
+            }
+            List<string> aDirs = Sorted(oFrom.PhysDirs);
+            aDirs.Reverse();
+            foreach (string sDir in aDirs)
+            {
+                if (oFromLib.Contains(sDir) || oTo.PhysDirs.Contains(sDir) || oCreated.Contains(sDir)) continue;
+                aActions.Add(new SyncAction { From = oFrom, To = oTo, Target = sDir, IsFolder = true });
+                AddParents(oCreated, sDir);
+            }
+        }
+
+        private static void AddParents(HashSet<string> oFolders, string sRel)
+        {
+            for (string sDir = Path.GetDirectoryName(sRel); !string.IsNullOrEmpty(sDir); sDir = Path.GetDirectoryName(sDir))
+            {
+                oFolders.Add(sDir);
             }
         }
 
