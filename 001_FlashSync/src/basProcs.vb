@@ -20,7 +20,7 @@ Module basProcs
     Public Function UnBSlashed(ByVal sPath As String, Optional ByVal bForWeb As Boolean = False) As String
         Dim cSlash As Char
         If bForWeb Then cSlash = "/"c Else cSlash = System.IO.Path.DirectorySeparatorChar
-        If sPath.Trim.EndsWith(cSlash) Then Return sPath.Substring(0, sPath.Length - 1) Else Return sPath.Trim
+        If sPath.Trim.EndsWith(cSlash) Then Return sPath.Trim.Substring(0, sPath.Trim.Length - 1) Else Return sPath.Trim
     End Function
     ''' <summary>
     ''' Zero becomes an empty string rather than "0"; 5 becomes "5".

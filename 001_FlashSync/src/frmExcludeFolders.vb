@@ -43,7 +43,12 @@ Public Class frmExcludeFolders
         Dim oChildNode As TreeNode
         Dim sDirs() As String
 
-        sDirs = Directory.GetDirectories(sDirectory)
+        ' A folder the user may not list is shown without subfolders.
+        Try
+            sDirs = Directory.GetDirectories(sDirectory)
+        Catch ex As UnauthorizedAccessException
+            Exit Sub
+        End Try
         If sDirs.Length > 0 Then
             For I = 0 To sDirs.Length - 1
                 oChildNode = oNode.Nodes.Add(Path.GetFileName(sDirs(I)))

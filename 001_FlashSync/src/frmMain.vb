@@ -643,6 +643,8 @@ Public Class frmMain
         Dim bFirstSynch   As Boolean
 
         m_oFlashSync = New FlashSyncDll.CSyncEngine
+        ' Errors of a run that ended early are not carried into this run's summary.
+        m_bWithErrors = False
 
         With m_oFlashSync
 
@@ -840,7 +842,7 @@ Public Class frmMain
 
         With dlg
             .InitialDirectory = APP_DATA_DIR
-            .Filter = "Cfg Files|*cfg|All Files|*.*"
+            .Filter = "Cfg Files|*.cfg|All Files|*.*"
             If .ShowDialog(Me) = DialogResult.OK Then
                 CommitControls()
                 'Tell the m_oSyncFile we are writing to a new file
@@ -1111,7 +1113,10 @@ Public Class frmMain
             Next sFolder
 
             If sAdditions.Length > 0 Then
-                colExclusions.AddRange(sAdditions)
+                ' A subfolder already listed, from an earlier run or another entry, is not added again.
+                For Each sFolder In sAdditions
+                    If Not colExclusions.Contains(sFolder) Then colExclusions.Add(sFolder)
+                Next sFolder
             End If
 
             With m_oSyncFile
@@ -1135,7 +1140,13 @@ Public Class frmMain
 
         If Directory.Exists(sStartFolder) Then
 
-            Dim sFolderList() As String = Directory.GetDirectories(sStartFolder)
+            Dim sFolderList() As String
+            ' A folder the user may not list adds no subfolders.
+            Try
+                sFolderList = Directory.GetDirectories(sStartFolder)
+            Catch ex As UnauthorizedAccessException
+                Return New String() {}
+            End Try
             Dim sSub As String
             Dim sSubFolderList() As String
             Dim lOriginalLength As Int32

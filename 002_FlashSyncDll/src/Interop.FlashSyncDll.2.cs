@@ -93,8 +93,9 @@ namespace FlashSyncDll
             try
             {
                 int index = 0;
-                int count = this.m_aEventSinkHelpers.Count;
-                // An empty list means there is nothing to match, and the method does nothing.
+                int count = (this.m_aEventSinkHelpers == null) ? 0 : this.m_aEventSinkHelpers.Count;
+                // No list (nothing added yet, or the last sink removed) or an empty one means there is
+                // nothing to match, and the method does nothing.
                 if ((0 < count))
                 {
                     do
@@ -169,7 +170,7 @@ namespace FlashSyncDll
             try
             {
                 int index = 0;
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = (this.m_aEventSinkHelpers == null) ? 0 : this.m_aEventSinkHelpers.Count;
                 if ((0 < count))
                 {
                     do
@@ -234,7 +235,7 @@ namespace FlashSyncDll
             try
             {
                 int index = 0;
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = (this.m_aEventSinkHelpers == null) ? 0 : this.m_aEventSinkHelpers.Count;
                 if ((0 < count))
                 {
                     do
@@ -299,7 +300,7 @@ namespace FlashSyncDll
             try
             {
                 int index = 0;
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = (this.m_aEventSinkHelpers == null) ? 0 : this.m_aEventSinkHelpers.Count;
                 if ((0 < count))
                 {
                     do
@@ -364,7 +365,7 @@ namespace FlashSyncDll
             try
             {
                 int index = 0;
-                int count = this.m_aEventSinkHelpers.Count;
+                int count = (this.m_aEventSinkHelpers == null) ? 0 : this.m_aEventSinkHelpers.Count;
                 if ((0 < count))
                 {
                     do

@@ -154,22 +154,31 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub StartSyncCopiesTheFilesButTheExcludedTypes()
+    Public Sub StartSyncCopiesTheFilesButTheExcludedFoldersAndTypes()
         Dim sOne As String = Directory.CreateDirectory(Path.Combine(m_sDir, "one")).FullName
         Dim sTwo As String = Directory.CreateDirectory(Path.Combine(m_sDir, "two")).FullName
         File.WriteAllText(Path.Combine(sOne, "a.txt"), "a")
         File.WriteAllText(Path.Combine(sOne, "b.tmp"), "b")
+        Dim sSkip As String = Directory.CreateDirectory(Path.Combine(sOne, "skip", "inner")).Parent.FullName
+        File.WriteAllText(Path.Combine(sSkip, "inner", "c.txt"), "c")
         'Both libraries exist, so this is a later sync and no first-sync message comes up
         File.WriteAllText(Path.Combine(sOne, "FSync_sync.dat"), "")
         File.WriteAllText(Path.Combine(sTwo, "FSync_sync.dat"), "")
         Dim frm As frmMain = Shown(Of frmMain)()
-        frm.OpenSyncFile(WriteConfig("sync", "[ExcludeTypes]" & vbNewLine & "t0=.TMP" & vbNewLine))
+        Dim sFile As String = WriteConfig("sync", "[ExcludeTypes]" & vbNewLine & "t0=.TMP" & vbNewLine & _
+                                                  "[ExcludeFolders]" & vbNewLine & "f0=<+>" & sSkip & vbNewLine)
+        frm.OpenSyncFile(sFile)
 
         frm.StartSync(True)
 
         Assert.Equal("a", File.ReadAllText(Path.Combine(sTwo, "a.txt")))
         Assert.False(File.Exists(Path.Combine(sTwo, "b.tmp")))
+        Assert.False(Directory.Exists(Path.Combine(sTwo, "skip")))
         Assert.Contains("File Added: " & Path.Combine(sTwo, "a.txt"), File.ReadAllText(Path.Combine(m_sDir, "sync.log")))
+        'The cascaded subfolder is listed once, however many runs follow
+        frm.StartSync(True)
+        frm.mnuFileSave.PerformClick()
+        Assert.Equal(New String() {"<+>" & sSkip, Path.Combine(sSkip, "inner")}, New CSettingsFileReader(sFile).AllValuesInSection("ExcludeFolders").Cast(Of String).ToArray)
     End Sub
 
 End Class

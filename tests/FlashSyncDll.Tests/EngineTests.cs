@@ -281,9 +281,15 @@ public class EngineTests : IDisposable
         CSyncEngine oEngine = new CSyncEngine();
         __CSyncEngine_FileAddedEventHandler oFirst = (ref string p) => m_aEvents.Add("first");
         __CSyncEngine_FileAddedEventHandler oSecond = (ref string p) => m_aEvents.Add("second");
+        // Removing a handler while no sink is connected does nothing.
+        oEngine.FileError -= (ref string p, ref short e, ref string d) => { };
+        oEngine.FileDeleted -= (ref string p) => { };
+        oEngine.FileModified -= (ref string p) => { };
+        oEngine.WorkStatus -= (ref int i, ref int n, ref string s) => { };
         oEngine.FileAdded += oFirst;
         oEngine.FileAdded += oSecond;
         oEngine.FileAdded -= oFirst;
+        oEngine.FileAdded -= oSecond;
         oEngine.FileAdded -= oSecond;
         oEngine.FileAdded += oSecond;
         oEngine.LibName = LIB;
