@@ -23,34 +23,13 @@ namespace FlashSyncDll
         private System.Runtime.InteropServices.UCOMIConnectionPoint m_ConnectionPoint;
         
         /// <summary>
-        /// Connects on the first subscription rather than in the constructor. The 16 bytes form the
-        /// interface ID that is passed to FindConnectionPoint.
+        /// Connects on the first subscription rather than in the constructor, to the connection
+        /// point for the __CSyncEngine source interface.
         /// </summary>
         private void Init()
         {
-            System.Runtime.InteropServices.UCOMIConnectionPoint tmp;
-            tmp = null;
-            Guid g;
-            byte[] g_x = new byte[16];
-            g_x[0] = 60;
-            g_x[1] = 38;
-            g_x[2] = 100;
-            g_x[3] = 175;
-            g_x[4] = 76;
-            g_x[5] = 125;
-            g_x[6] = 191;
-            g_x[7] = 71;
-            g_x[8] = 173;
-            g_x[9] = 37;
-            g_x[10] = 32;
-            g_x[11] = 207;
-            g_x[12] = 160;
-            g_x[13] = 27;
-            g_x[14] = 55;
-            g_x[15] = 94;
-            g = new System.Guid(g_x);
-            this.m_ConnectionPointContainer.FindConnectionPoint(ref g, out tmp);
-            this.m_ConnectionPoint = ((System.Runtime.InteropServices.UCOMIConnectionPoint)(tmp));
+            Guid g = typeof(__CSyncEngine).GUID;
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref g, out this.m_ConnectionPoint);
             // A fresh list starts every connection, so stored cookies always belong to the current
             // connection point.
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();
@@ -72,12 +51,10 @@ namespace FlashSyncDll
                 // Every subscription gets its own helper and cookie, even when the same handler is
                 // added again.
                 __CSyncEngine_SinkHelper helper = new __CSyncEngine_SinkHelper();
-                int cookie = 0;
                 // Advise runs before the helper goes into the list. If it throws, nothing is
-                // stored and the list holds no helper without a cookie.
-                this.m_ConnectionPoint.Advise(helper, out cookie);
-                // Unadvise later needs this cookie to detach exactly this sink.
-                helper.m_dwCookie = cookie;
+                // stored and the list holds no helper without a cookie. Unadvise later needs this
+                // cookie to detach exactly this sink.
+                this.m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                 helper.m_FileErrorDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
@@ -149,9 +126,7 @@ namespace FlashSyncDll
                     this.Init();
                 }
                 __CSyncEngine_SinkHelper helper = new __CSyncEngine_SinkHelper();
-                int cookie = 0;
-                this.m_ConnectionPoint.Advise(helper, out cookie);
-                helper.m_dwCookie = cookie;
+                this.m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                 helper.m_FileDeletedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
@@ -214,9 +189,7 @@ namespace FlashSyncDll
                     this.Init();
                 }
                 __CSyncEngine_SinkHelper helper = new __CSyncEngine_SinkHelper();
-                int cookie = 0;
-                this.m_ConnectionPoint.Advise(helper, out cookie);
-                helper.m_dwCookie = cookie;
+                this.m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                 helper.m_FileModifiedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
@@ -279,9 +252,7 @@ namespace FlashSyncDll
                     this.Init();
                 }
                 __CSyncEngine_SinkHelper helper = new __CSyncEngine_SinkHelper();
-                int cookie = 0;
-                this.m_ConnectionPoint.Advise(helper, out cookie);
-                helper.m_dwCookie = cookie;
+                this.m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                 helper.m_FileAddedDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
@@ -344,9 +315,7 @@ namespace FlashSyncDll
                     this.Init();
                 }
                 __CSyncEngine_SinkHelper helper = new __CSyncEngine_SinkHelper();
-                int cookie = 0;
-                this.m_ConnectionPoint.Advise(helper, out cookie);
-                helper.m_dwCookie = cookie;
+                this.m_ConnectionPoint.Advise(helper, out helper.m_dwCookie);
                 helper.m_WorkStatusDelegate = handler;
                 this.m_aEventSinkHelpers.Add(helper);
             }
