@@ -203,7 +203,7 @@ Module basProcs
     Public Function GetOSVersion(ByVal iPlatform As PlatformID) As Double
         Dim osVersion As OperatingSystem = System.Environment.OSVersion
         If osVersion.Platform = iPlatform Then
-            Return (osVersion.Version.Major + CDbl(osVersion.Version.Minor / 10))
+            Return (osVersion.Version.Major + osVersion.Version.Minor / 10)
         Else
             Return 0
         End If
